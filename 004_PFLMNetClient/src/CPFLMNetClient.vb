@@ -22,7 +22,7 @@ Public Class CPFLMNetClient
     ''' The Key used to send the hello message initially in SendHelloMessage
     ''' This is not stripped when passed within the hello message
     ''' </summary>
-    Const INITIAL_PASSKEY As String = "INITIAL-PASSKEY-PLACEHOLDER"
+    Const INITIAL_PASSKEY As String = "YOUR-HELLO-PASSKEY-GUID"
 
     Private m_lCustomerNumber As Long
     Private m_strPasskey As String
