@@ -55,7 +55,7 @@ Public Class CSIMWrapper
 
     Public Sub New()
         m_FlmSim = New FLMSIMClass()
-        m_UpgradeDialog = New UpgradeDialogClass()
+        m_UpgradeDialog = CreateObject("PUpgradeDialog.UpgradeDialog")
     End Sub
 
     Public Property UserName() As String
