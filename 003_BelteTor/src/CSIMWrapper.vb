@@ -64,6 +64,9 @@ Public Class CSIMWrapper
         ' This must come before Start, because the apartment state cannot be changed once the
         ' thread is running.
         Me.m_FlmAccessThread.SetApartmentState(ApartmentState.STA)
+        ' Nothing sets Terminate, so the waiting worker must not keep the process alive once the
+        ' service has ended.
+        Me.m_FlmAccessThread.IsBackground = True
         Me.m_bVerifyOK = False
 
         m_FlmAccessThread.Start()
