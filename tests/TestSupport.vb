@@ -87,17 +87,16 @@ Module TestSupport
     End Sub
 
     ''' <summary>
-    ''' Runs an action that raises message boxes, closing each and returning their texts.
+    ''' Runs an action on the forms given, closing every other form it opens: a message box is
+    ''' recorded by its text, any other form by its type name.
     ''' </summary>
-    Public Function CloseMessageBoxes(ByVal fnAction As Action) As List(Of String)
-        Dim strTexts As New List(Of String)
+    Public Function CloseOtherForms(ByVal fnAction As Action, ByVal ParamArray frmKept() As Form) As List(Of String)
+        Dim strClosed As New List(Of String)
         Dim tmrCloser As New Timer With {.Interval = 100}
         AddHandler tmrCloser.Tick, Sub()
-                                       For Each frmOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                           If frmOpen.GetType().Name = "MessageBoxForm" Then
-                                               strTexts.Add(CStr(GetField(frmOpen, "msgbox_text")))
-                                               frmOpen.Close()
-                                           End If
+                                       For Each frmOpen As Form In Application.OpenForms.Cast(Of Form).Except(frmKept).ToList()
+                                           strClosed.Add(If(frmOpen.GetType().Name = "MessageBoxForm", CStr(GetField(frmOpen, "msgbox_text")), frmOpen.GetType().Name))
+                                           frmOpen.Close()
                                        Next
                                    End Sub
         tmrCloser.Start()
@@ -106,6 +105,6 @@ Module TestSupport
         Finally
             tmrCloser.Dispose()
         End Try
-        Return strTexts
+        Return strClosed
     End Function
 End Module
