@@ -144,8 +144,9 @@ Public Class ServerTests
         Dim lError As Integer
         Dim strError As String = ""
         Assert.True(udtClient.SendLicenseReleaseMessage(lError, strError), strError)
-        WaitUntil(Function() License("SN-1").AvailableSeats = 2)
-        Assert.Empty(ActiveLicenses())
+        ' The seat comes back before the active licence is removed: wait for the removal.
+        WaitUntil(Function() ActiveLicenses().Count = 0)
+        Assert.Equal(2L, License("SN-1").AvailableSeats)
     End Sub
 
     <Fact>
