@@ -114,6 +114,19 @@ Public Class ManagerTests
         Using udtKey = Registry.LocalMachine.OpenSubKey(GetRegistryKey())
             Assert.Equal("0.0.0.0", udtKey.GetValue("IPAddress"))
         End Using
+
+        ' A file where the key belongs makes the save fail, which is reported and not called a success.
+        Registry.LocalMachine.DeleteSubKeyTree(GetRegistryKey())
+        Dim strBlocked As String = IO.Path.Combine(m_strTempFolder, "registry", "LocalMachine", "software", "predator", "flmservice")
+        IO.File.WriteAllText(strBlocked, "")
+        Try
+            Using frmNetwork As New NetworkPropertiesForm
+                frmNetwork.Show()
+                Assert.Equal({frmNetwork.Text & " was unable to save data to the registry. Verify you have write access to the registry."}, CloseOtherForms(Sub() frmNetwork.btnOK.PerformClick(), frmNetwork))
+            End Using
+        Finally
+            IO.File.Delete(strBlocked)
+        End Try
     End Sub
 
     <Fact>

@@ -45,7 +45,7 @@ Partial Class NetworkPropertiesForm
         'nudPort
         '
         Me.nudPort.Location = New System.Drawing.Point(256, 160)
-        Me.nudPort.Maximum = New Decimal(New Integer() {65000, 0, 0, 0})
+        Me.nudPort.Maximum = New Decimal(New Integer() {65535, 0, 0, 0})
         Me.nudPort.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
         Me.nudPort.Name = "nudPort"
         Me.nudPort.Size = New System.Drawing.Size(267, 20)

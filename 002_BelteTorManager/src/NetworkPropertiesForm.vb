@@ -33,7 +33,7 @@ Public Class NetworkPropertiesForm
         Else
             m_strIPAddress = txtIPAddress.Text
         End If
-        ' The control limits the port to 1 to 65000, so this conversion cannot overflow.
+        ' The control limits the port to 1 to 65535, so this conversion cannot overflow.
         m_lPort = Convert.ToInt64(nudPort.Value)
 
         ' only disable the service if it is currently running
@@ -71,6 +71,9 @@ Public Class NetworkPropertiesForm
             End If
         End If
 
+        ' A failed save or restart has been reported above and is not shown as a success.
+        If (Me.DialogResult = DialogResult.Cancel) Then Exit Sub
+
         MsgBox("Service Network information updated successfully")
         Me.DialogResult = DialogResult.OK
 
@@ -97,7 +100,7 @@ Public Class NetworkPropertiesForm
             chkAny.CheckState = CheckState.Unchecked
         End If
 
-        ' The stored port must lie within the control's 1 to 65000 range; the Value setter throws
+        ' The stored port must lie within the control's 1 to 65535 range; the Value setter throws
         ' otherwise.
         nudPort.Value = m_lPort
 

@@ -169,6 +169,7 @@ Module ServiceControl
             End If
         Catch ex As Exception
             ' If we cannot read from the registry just set the default values
+            If (Not BelteTorKey Is Nothing) Then BelteTorKey.Close()
             strIPAddress = "0.0.0.0"
             lPort = 1024
         End Try
@@ -187,6 +188,7 @@ Module ServiceControl
                 If (BelteTorKey.GetValue("Enabled", 0) <> 0) Then
                     bFIPS = True
                 End If
+                BelteTorKey.Close()
             End If
         Catch ex As Exception
             ' Default value for bFIPS is False, nothing to catch
@@ -206,7 +208,7 @@ Module ServiceControl
             If (BelteTorKey Is Nothing) Then
                 ' Creating the key under HKLM needs write access; a failure throws and is reported
                 ' as False.
-                Registry.LocalMachine.CreateSubKey(strKey)
+                Registry.LocalMachine.CreateSubKey(strKey).Close()
                 BelteTorKey = Registry.LocalMachine.OpenSubKey(strKey, True)
             End If
 

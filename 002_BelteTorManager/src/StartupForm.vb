@@ -20,6 +20,9 @@ Public Class StartupForm
 
    Private Sub StartupForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
       If (ServiceControl.ServiceIsRunning) Then
+         btnStartupCheck.Enabled = False
+         btnUpgrade.Enabled = False
+         btnServiceProperties.Enabled = False
          btnServiceStart.Enabled = False
          btnServiceStop.Enabled = True
       Else

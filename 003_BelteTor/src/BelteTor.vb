@@ -159,7 +159,8 @@ Public Class BelteTor
         Dim strFLMRegValue As String
         Dim arrFLMValueNames() As String
 
-        ' Any exception here is swallowed, and the values set before the failing step remain.
+        ' Any exception here is logged and closes the key, and the values set before the failing
+        ' step remain.
         Try
             ' Create the FLM registry key
             strFLMRegKey = "Software\Predator\FLMService"
@@ -200,6 +201,8 @@ Public Class BelteTor
             End If
 
         Catch ex As Exception
+            WriteToErrorLog(ex.ToString(), EventLogEntryType.Error)
+            If Not rkFLM Is Nothing Then rkFLM.Close()
         End Try
 
     End Sub
