@@ -123,27 +123,21 @@ Module ServiceControl
     ' Just a function to pass the name of the service to other form callers.
     Public Function GetServiceName() As String
 
-        Dim strSvcName As String = "Predator FLM Service"
-
-        Return strSvcName
+        Return "Predator FLM Service"
 
     End Function
 
     ' Just a function to pass the name of the registry key to other callers.
     Public Function GetRegistryKey() As String
 
-        Dim strKey As String = "Software\Predator\FLMService"
-
-        Return strKey
+        Return "Software\Predator\FLMService"
 
     End Function
 
     ' Just a function to pass the name of the FIPS registry key to other callers.
     Public Function GetFIPSRegistryKey() As String
 
-        Dim strKey As String = "SYSTEM\CurrentControlSet\Control\Lsa\FipsAlgorithmPolicy"
-
-        Return strKey
+        Return "SYSTEM\CurrentControlSet\Control\Lsa\FipsAlgorithmPolicy"
 
     End Function
 

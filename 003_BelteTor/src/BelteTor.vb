@@ -123,8 +123,7 @@ Public Class BelteTor
         If (bStartPFLM) Then
             m_SIMWrapper = Nothing
             m_udtServerClient = Nothing
-            Dim serviceException As New TypeLoadException()
-            Throw serviceException
+            Throw New TypeLoadException()
         End If
     End Sub
 
@@ -154,7 +153,7 @@ Public Class BelteTor
 
     Private Sub ReadFromRegistry()
         ' Declare local variables
-        Dim rkFLM As Microsoft.Win32.RegistryKey
+        Dim rkFLM As Microsoft.Win32.RegistryKey = Nothing
         Dim strFLMRegKey As String
         Dim strFLMRegValue As String
         Dim arrFLMValueNames() As String

@@ -477,7 +477,6 @@ Friend Class CPFLMServerClient
             Dim eMsgType As PMsgType = udtPXML.DetermineMessageType(udtDoc)
             Dim strError As String = ""
             Dim lErrorCode As Long
-            Dim strPath As String = AppDomain.CurrentDomain.SetupInformation.ApplicationBase
 
             Select Case eMsgType
 

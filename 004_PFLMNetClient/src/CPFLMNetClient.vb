@@ -66,7 +66,6 @@ Public Class CPFLMNetClient
         Dim tcpClient As TcpClient = Nothing
         Dim networkStream As NetworkStream = Nothing
         Try
-            Const HEART_BEAT_RESPONSE_TIME_ALLOWED As Integer = 1500 ' Time in ms to wait to receive data
             Dim lNumBytesRead As Integer
             Dim szSendData As String
             Dim szReceiveData As String
@@ -129,7 +128,6 @@ Public Class CPFLMNetClient
             Dim xmlDoc As New XmlDocument
             xmlDoc.LoadXml(szSendData) ' put into xml
 
-            Dim strFilePath As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase
             Dim MsgType As PMsgType = XMLParser.DetermineMessageType(xmlDoc) ' Determine Message Type
 
             If MsgType <> PMsgType.PMSG_HELLO_RESPONSE Then
@@ -198,7 +196,6 @@ Public Class CPFLMNetClient
         Dim tcpClient As TcpClient = Nothing
         Dim networkStream As NetworkStream = Nothing
         Try
-            Const HEART_BEAT_RESPONSE_TIME_ALLOWED As Integer = 1500 ' Time in ms to wait to receive data
             Dim lNumBytesRead As Integer
 
             ' Send Message
@@ -268,7 +265,6 @@ Public Class CPFLMNetClient
             Dim xmlDoc As New XmlDocument
             xmlDoc.LoadXml(szSendData) 'put into xml
 
-            Dim strFilePath As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase
             Dim MsgType As PMsgType = XMLParser.DetermineMessageType(xmlDoc)
 
             If MsgType <> PMsgType.PMSG_LICENSE_REQUEST_RESPONSE Then
@@ -358,7 +354,6 @@ Public Class CPFLMNetClient
         Dim networkStream As NetworkStream = Nothing
         Try
 
-            Const HEART_BEAT_RESPONSE_TIME_ALLOWED As Integer = 1500 ' Time in ms to wait to receive data
             Dim lNumBytesRead As Integer
 
 
@@ -426,7 +421,6 @@ Public Class CPFLMNetClient
             Dim xmlDoc As New XmlDocument
             xmlDoc.LoadXml(szSendData)
 
-            Dim strFilePath As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase
             Dim MsgType As PMsgType = XMLParser.DetermineMessageType(xmlDoc)
 
             If MsgType <> PMsgType.PMSG_HEARTBEAT_RESPONSE Then
@@ -505,7 +499,6 @@ Public Class CPFLMNetClient
         Dim tcpClient As TcpClient = Nothing
         Dim networkStream As NetworkStream = Nothing
         Try
-            Const HEART_BEAT_RESPONSE_TIME_ALLOWED As Integer = 1500 ' Time in ms to wait to receive data
 
             Dim XMLParser As New CPXML
             Dim licenseRelease As New CLicenseReleaseMessage

@@ -1033,7 +1033,7 @@ Friend Class CPXML
             oAssembly = System.Reflection.Assembly.GetExecutingAssembly
 
             ' Extract the name of this assembly
-            oTempAssemblyName = CType(Me.GetType.Assembly.GetName, System.Reflection.AssemblyName)
+            oTempAssemblyName = Me.GetType.Assembly.GetName
             ' The name comes from the type's own assembly, and the stream comes from the
             ' executing assembly. For this Friend class both are the same assembly.
             strAssemblyName = oTempAssemblyName.Name
