@@ -142,7 +142,7 @@ Friend Class CPFLMServerClient
             Dim bSuccess As Boolean = False
 
             If (udtXMLDoc.LicenseFileExists = False) Then
-                lErrorCode = 7
+                lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
                 strError = "License file " & udtXMLDoc.LicenseFilePath & " does not exist."
                 Me.WriteDebuggingInformation(Format(dteDateTime, "Short Date") & " " & Format(dteDateTime, "Long Time") & " Unable to open license file for GUID: " & m_strGUID & vbNewLine)
                 Return False
@@ -169,7 +169,7 @@ Friend Class CPFLMServerClient
             End If
 
         Catch udtError As Exception
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = udtError.ToString()
             Me.WriteDebuggingInformation(Format(dteDateTime, "Short Date") & " " & Format(dteDateTime, "Long Time") & " license file parsing exception: " & strError & vbNewLine)
             Return False
@@ -191,7 +191,7 @@ Friend Class CPFLMServerClient
         ' Make sure we are not already listening
         Me.m_rwLock.AcquireReaderLock(5000)
         If (Me.m_nState <> STATE_IDLE) Then
-            lErrorCode = 9
+            lErrorCode = PErrorType.PERROR_ALREADY_LISTENING
             strError = "The server is already listening to the port or is trying to cancel."
             Me.m_rwLock.ReleaseReaderLock()
             Return False
@@ -208,7 +208,7 @@ Friend Class CPFLMServerClient
 
             Return True
         Catch udtError As Exception
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = udtError.ToString()
             Return False
         End Try
@@ -520,7 +520,7 @@ Friend Class CPFLMServerClient
                             .OldPasskey = udtLicenseRequest.Passkey
                             .NewPasskey = System.Guid.NewGuid().ToString()
                             .Handle = System.Guid.NewGuid().ToString()
-                            .ErrorCode = 1
+                            .ErrorCode = PErrorType.PERROR_NO_LICENSE_AVAILABLE
                             .ErrorDescription = "No Licenses are currently available for this product."
 
                             SyncLock (m_udtLicenseArray)
@@ -529,7 +529,7 @@ Friend Class CPFLMServerClient
                                         If (AddActiveLicense(.NewPasskey, udtLicense, udtLicenseRequest, .Handle) = False) Then
                                             Exit For
                                         Else
-                                            .ErrorCode = 0
+                                            .ErrorCode = PErrorType.PERROR_SUCCESS
                                             .ErrorDescription = "Success"
                                             Exit For
                                         End If

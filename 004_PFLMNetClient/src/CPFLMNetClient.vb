@@ -53,12 +53,12 @@ Public Class CPFLMNetClient
     End Sub
 
     Public Function SendHelloMessage(ByRef lErrorCode As Integer, ByRef strError As String) As Boolean
-        lErrorCode = 0 ' No error
+        lErrorCode = PErrorType.PERROR_SUCCESS
         strError = "The license was retrieved successfully"
 
         ' If already has a license, return an error.
         If m_bHasValidLicense Then
-            lErrorCode = 2
+            lErrorCode = PErrorType.PERROR_LICENSE_ALREADY_EXISTS
             strError = "A license has already been granted for this product on this PC."
             Return False
         End If
@@ -111,7 +111,7 @@ Public Class CPFLMNetClient
 
                     If DateDiff(DateInterval.Second, startTimeHello, Now()) > m_lTimeout Then
                         bWaitingForResponseForLoop = False
-                        lErrorCode = 4
+                        lErrorCode = PErrorType.PERROR_TIMEOUT
                         strError = "The CPFLMNetClient object timed out while waiting for a response from the server."
                         networkStream.Close()
                         tcpClient.Close()
@@ -131,7 +131,7 @@ Public Class CPFLMNetClient
             Dim MsgType As PMsgType = XMLParser.DetermineMessageType(xmlDoc) ' Determine Message Type
 
             If MsgType <> PMsgType.PMSG_HELLO_RESPONSE Then
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was not a valid response."
                 Return False
 
@@ -144,7 +144,7 @@ Public Class CPFLMNetClient
                 End If
 
                 If Not XMLParser.ParseHelloMessageResponse(xmlDoc, helloResponse) Then
-                    lErrorCode = 6
+                    lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                     strError = "The response from the server was not a valid response."
                     Return False
                 Else
@@ -153,11 +153,11 @@ Public Class CPFLMNetClient
                     szNewPasskey = helloResponse.NewPasskey
 
                     If m_strPasskey <> szReceivedPasskey Then
-                        lErrorCode = 6
+                        lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                         strError = "The response from the server was not a valid response."
                         Return False
                     Else
-                        lErrorCode = 0
+                        lErrorCode = PErrorType.PERROR_SUCCESS
                         strError = ""
                         m_strPasskey = szNewPasskey
                         Return True
@@ -168,7 +168,7 @@ Public Class CPFLMNetClient
 
 
         Catch e As Exception
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = e.ToString()
 
             If networkStream IsNot Nothing Then
@@ -188,7 +188,7 @@ Public Class CPFLMNetClient
     Public Function SendLicenseRequestMessage(ByVal strSerialNumber As String, ByVal strAccessCode As String, ByVal strPCName As String, ByVal strUserName As String, ByRef lErrorCode As Integer, ByRef strError As String) As Boolean
         ' Error out if already has a valid license
         If m_bHasValidLicense Then
-            lErrorCode = 2
+            lErrorCode = PErrorType.PERROR_LICENSE_ALREADY_EXISTS
             strError = "A license has already been granted for this product on this PC."
             Return False
         End If
@@ -248,7 +248,7 @@ Public Class CPFLMNetClient
 
                     If DateDiff(DateInterval.Second, startTimeLicenseRequest, Now()) > m_lTimeout Then
                         bWaitingForResponseForLoop = False
-                        lErrorCode = 4
+                        lErrorCode = PErrorType.PERROR_TIMEOUT
                         strError = "The CPFLMNetClient object timed out while waiting for a response from the server."
                         networkStream.Close()
                         tcpClient.Close()
@@ -268,7 +268,7 @@ Public Class CPFLMNetClient
             Dim MsgType As PMsgType = XMLParser.DetermineMessageType(xmlDoc)
 
             If MsgType <> PMsgType.PMSG_LICENSE_REQUEST_RESPONSE Then
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was not a valid response."
                 Return False
             Else
@@ -279,7 +279,7 @@ Public Class CPFLMNetClient
                 End If
 
                 If Not XMLParser.ParseLicenseRequestResponse(xmlDoc, licenseRequestResponse) Then
-                    lErrorCode = 6
+                    lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                     strError = "The response from the server was not a valid response."
                     Return False
                 Else
@@ -293,19 +293,19 @@ Public Class CPFLMNetClient
                     lCustomerNumber = licenseRequestResponse.CustomerNumber
                     szHandle = licenseRequestResponse.Handle
 
-                    If lErrorCode <> 0 Then
+                    If lErrorCode <> PErrorType.PERROR_SUCCESS Then
                         ' There was an error getting a license - so don't let such heartbeats go on
                         m_bHasValidLicense = False
                         Return False
                     Else
 
                         If m_strPasskey <> szReceivedPasskey Then
-                            lErrorCode = 6
+                            lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                             strError = "The response from the server was not a valid response."
                             Return False
                         Else
 
-                            lErrorCode = 0
+                            lErrorCode = PErrorType.PERROR_SUCCESS
                             strError = ""
                             m_strPasskey = szNewPasskey
                             m_lCustomerNumber = lCustomerNumber
@@ -323,7 +323,7 @@ Public Class CPFLMNetClient
 
 
         Catch e As Exception
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = e.ToString()
             m_bHasValidLicense = False
 
@@ -345,7 +345,7 @@ Public Class CPFLMNetClient
         ' Make sure has a valid license, if not error
 
         If Not m_bHasValidLicense Then
-            lErrorCode = 3
+            lErrorCode = PErrorType.PERROR_NO_LICENSE_EXISTS
             strError = "No license has been granted for this product on this PC for hbm."
             Return False
         End If
@@ -399,7 +399,7 @@ Public Class CPFLMNetClient
 
                     If DateDiff(DateInterval.Second, startTimeHeartbeat, Now()) > m_lTimeout Then
                         bWaitingForResponseForLoop = False
-                        lErrorCode = 4
+                        lErrorCode = PErrorType.PERROR_TIMEOUT
                         strError = "The CPFLMNetClient object timed out while waiting for a response from the server."
                         networkStream.Close()
                         tcpClient.Close()
@@ -412,7 +412,7 @@ Public Class CPFLMNetClient
             tcpClient.Close()
 
             If lNumBytesRead = 0 Then
-                lErrorCode = 4
+                lErrorCode = PErrorType.PERROR_TIMEOUT
                 strError = "The server did not respond to this request."
                 Return False
             End If
@@ -424,19 +424,19 @@ Public Class CPFLMNetClient
             Dim MsgType As PMsgType = XMLParser.DetermineMessageType(xmlDoc)
 
             If MsgType <> PMsgType.PMSG_HEARTBEAT_RESPONSE Then
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was not a valid heartbeat response."
                 Return False
             Else
                 Dim heartbeatResponse As New CHeartbeatMessageResponse
 
                 If Not XMLParser.ValidateXMLConformsToSchema(xmlDoc, "PHeartbeatMsgResponseSchema.xsd", lErrorCode, strError) Then
-                    lErrorCode = 6
+                    lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                     strError = "The response from the server did not conform to a heartbeat response."
                     Return False
                 End If
                 If Not XMLParser.ParseHeartbeatMessageResponse(xmlDoc, heartbeatResponse) Then
-                    lErrorCode = 6
+                    lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                     strError = "The response from the server was not parsable."
                     Return False
                 Else
@@ -448,17 +448,17 @@ Public Class CPFLMNetClient
                     szNewPasskey = heartbeatResponse.NewPasskey
 
                     If lValidate = 0 Then ' Heartbeat Error--Didn't receive valid heartbeat message from server
-                        lErrorCode = 3
+                        lErrorCode = PErrorType.PERROR_NO_LICENSE_EXISTS
                         strError = "The validation from the server response is incorrect."
                         Return False
                     Else
                         If m_strPasskey <> szReceivedPasskey Then
-                            lErrorCode = 6
+                            lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                             strError = "The response from the server was from a different request."
                             Return False
                         Else
                             ' Reset the error variables
-                            lErrorCode = 0
+                            lErrorCode = PErrorType.PERROR_SUCCESS
                             strError = ""
                             m_strPasskey = szNewPasskey
                             Return True
@@ -471,7 +471,7 @@ Public Class CPFLMNetClient
 
 
         Catch e As Exception
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = e.ToString()
 
             If networkStream IsNot Nothing Then
@@ -491,7 +491,7 @@ Public Class CPFLMNetClient
     Public Function SendLicenseReleaseMessage(ByRef lErrorCode As Integer, ByRef strError As String) As Boolean
         ' Make sure has a valid license, if not error
         If Not m_bHasValidLicense Then
-            lErrorCode = 3
+            lErrorCode = PErrorType.PERROR_NO_LICENSE_EXISTS
             strError = "No license has been granted for this product on this PC."
             Return False
         End If
@@ -525,7 +525,7 @@ Public Class CPFLMNetClient
             networkStream.Close()
             tcpClient.Close()
 
-            lErrorCode = 0
+            lErrorCode = PErrorType.PERROR_SUCCESS
             strError = ""
 
             ReleaseLicense()
@@ -534,7 +534,7 @@ Public Class CPFLMNetClient
             Return True
 
         Catch e As Exception
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = e.ToString()
             m_bHasValidLicense = False ' Even with exception assume it's responsible for closing
 

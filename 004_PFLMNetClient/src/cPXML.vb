@@ -1047,7 +1047,7 @@ Friend Class CPXML
             ' When no resource of that name is embedded, the method returns False with code 5
             ' before reading anything.
             If oStream Is Nothing Then
-                lErrorCode = 5
+                lErrorCode = PErrorType.PERROR_COULD_NOT_VALIDATE_SCHEMA
                 m_strValidationErrors = "Unable to locate XSD resources"
                 ValidateXMLConformsToSchema = False
                 Exit Function
@@ -1082,17 +1082,17 @@ Friend Class CPXML
             ' counts as success. The handler keeps only the latest message, so strError
             ' carries the last error reported, not every one.
             If m_strValidationErrors = "" Then
-                lErrorCode = 0
+                lErrorCode = PErrorType.PERROR_SUCCESS
                 strError = "Success"
                 ValidateXMLConformsToSchema = True
             Else
-                lErrorCode = 5
+                lErrorCode = PErrorType.PERROR_COULD_NOT_VALIDATE_SCHEMA
                 strError = m_strValidationErrors
                 ValidateXMLConformsToSchema = False
             End If
 
         Catch ex As Exception
-            lErrorCode = 5
+            lErrorCode = PErrorType.PERROR_COULD_NOT_VALIDATE_SCHEMA
             strError = ex.ToString
             ValidateXMLConformsToSchema = False
         End Try
@@ -1280,7 +1280,7 @@ Friend Class CPXML
             ' Code 7 covers an unreadable or missing file, malformed XML, non-numeric
             ' CustomerNumber or NumSeats, and licence fields that come before any License
             ' element.
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = ex.ToString
             ParseLicenseFile = False
             Exit Function
@@ -1302,12 +1302,12 @@ Friend Class CPXML
             Dim oEncrypt As New CEncrypt
             strOutXML = oEncrypt.DecryptEnhancedHardCoded3DES(strInXML)
 
-            lErrorCode = 0
+            lErrorCode = PErrorType.PERROR_SUCCESS
             strError = "Success"
             DecryptLicenseFile = True
 
         Catch ex As Exception
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = ex.ToString
             DecryptLicenseFile = False
         End Try
