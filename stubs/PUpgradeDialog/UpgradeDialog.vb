@@ -1,5 +1,5 @@
 ' Stand-in for the native upgrade dialog, which cannot be had here: a plain Windows Forms dialog
-' behind 001's IUpgradeDialog3, created by its ProgId.
+' behind PUPGRADEDIALOGLib's IUpgradeDialog3, created by its ProgId.
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports PUPGRADEDIALOGLib
